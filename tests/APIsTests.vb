@@ -1,10 +1,9 @@
 ' Each test writes its own desktop.txt for the user32 stand-in, calls APIs as a caller would and
 ' reads the desktop back. One class, so that they never run at once on the shared file.
 Public Class APIsTests
-    Private Shared Function Desktop(ParamArray windows As String()) As String()
+    Private Shared Sub Desktop(ParamArray windows As String())
         File.WriteAllLines("desktop.txt", windows)
-        Return windows
-    End Function
+    End Sub
 
     Private Shared Function Shown() As String()
         Return File.ReadAllLines("desktop.txt").Select(Function(line) String.Join(" ", line.Split(" "c).Take(3))).ToArray()
