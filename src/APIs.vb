@@ -59,7 +59,7 @@ Public Class APIs
         Public b As Integer '//    Height Of Bottom Border That Retains Its Size
     End Structure
     <DllImport("user32", EntryPoint:="GetLayeredWindowAttributes")> _
- Public Shared Function GetLayeredWindowAttributes(ByVal hWnd As Integer, ByVal crey As Byte, ByVal alpha As Byte, ByVal dwFlags As Integer) As Integer
+ Public Shared Function GetLayeredWindowAttributes(ByVal hWnd As Integer, ByRef crey As Integer, ByRef alpha As Byte, ByRef dwFlags As Integer) As Integer
     End Function
     <DllImport("user32", EntryPoint:="WindowFromPoint")> _
      Public Shared Function WindowFromPoint(ByVal x As Integer, ByVal y As Integer) As Integer
@@ -68,7 +68,7 @@ Public Class APIs
     <DllImport("user32", EntryPoint:="GetParent")> _
     Public Shared Function GetParent(ByVal hWnd As Integer) As Integer
     End Function
-    <DllImport("user32", EntryPoint:="GetParentOwner")> _
+    <DllImport("user32", EntryPoint:="GetParent")> _
    Public Shared Function GetParentOwner(ByVal hWnd As Integer) As Integer
     End Function
 
@@ -109,6 +109,7 @@ Public Class APIs
     Public Shared Function GetVistaStartMenuWnd(ByVal taskBarWnd As IntPtr) As IntPtr
         ' get process id for the window
         Dim processId As Integer
+        vistaStartMenuWnd = IntPtr.Zero
         GetWindowThreadProcessId(taskBarWnd, processId)
 
         ' use process id to create Process object
@@ -122,8 +123,7 @@ Public Class APIs
                 EnumThreadWindows(t.Id, New EnumThreadProc(AddressOf MyEnumThreadWindowsProc), IntPtr.Zero)
             Next
         End If
-        ' vistaStartMenuWnd is shared and never reset, so a match from an earlier call is returned
-        ' again when this call finds none; if nothing ever matched it is IntPtr.Zero.
+        ' vistaStartMenuWnd is reset above, so it is IntPtr.Zero when this call finds no match.
         Return vistaStartMenuWnd
     End Function
 
@@ -193,7 +193,7 @@ Public Class APIs
     End Function
     Public Declare Auto Function TaskDialog Lib "comctl32" _
    (ByVal HandleToWindow As IntPtr, ByVal Instance As IntPtr, ByVal WindowTitle As String, ByVal Heading As String, ByVal Content As String, ByVal Buttons As Integer, ByVal DialogIcon As Integer, ByRef PushedButton As Integer) As Integer
-    <DllImport("dwmapi", CharSet:=CharSet.Auto, SetLastError:=True)> Public Shared Function DwmIsCompositionEnabled(ByRef Enabled As Boolean) As Boolean
+    <DllImport("dwmapi", CharSet:=CharSet.Auto, SetLastError:=True)> Public Shared Function DwmIsCompositionEnabled(ByRef Enabled As Boolean) As Integer
     End Function
 
     Public Declare Function FindWindow Lib "user32.dll" Alias "FindWindowA" (<MarshalAs(UnmanagedType.LPStr)> ByVal lpClassName As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpWindowName As String) As Integer

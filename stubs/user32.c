@@ -1,5 +1,5 @@
 /* Stand-in for Windows' user32.dll and the shell's taskbar, so that HideD's APIs run on Linux.
-   It exports the six entry points that APIs' own code calls. Its desktop is desktop.txt in the
+   It exports the seven entry points that APIs' own code calls. Its desktop is desktop.txt in the
    current directory, one window a line: "handle parent shown class caption" (parent 0 for a
    top-level window; shown 1 or 0; the caption is the rest of the line and may be empty).
    Each call reads the file; ShowWindow writes it back. */
@@ -77,6 +77,12 @@ int ShowWindow(intptr_t hwnd, int cmdShow) {
     w->shown = cmdShow != 0;
     save(windows, n);
     return wasShown;
+}
+
+intptr_t GetParent(intptr_t hwnd) {
+    Window windows[MAX_WINDOWS];
+    Window *w = find(windows, load(windows), hwnd);
+    return w ? w->parent : 0;
 }
 
 unsigned int GetWindowThreadProcessId(intptr_t hwnd, int *processId) {

@@ -32,4 +32,10 @@ Public Class APIsTests
         APIs.Hideit()
         Assert.Equal({"21 0 0", "22 0 1", "23 0 0"}, Shown())
     End Sub
+
+    <Fact>
+    Public Sub GetParentOwnerReturnsTheTaskbarOfItsStartButton()
+        Desktop("31 0 1 Shell_TrayWnd", "32 31 1 Button Start")
+        Assert.Equal(31, APIs.GetParentOwner(32))
+    End Sub
 End Class
